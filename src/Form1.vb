@@ -770,6 +770,7 @@ Public Class Form1
 
                 Else
                     mymaze.create()
+                    player_add()
                     Invalidate()
                 End If
 
