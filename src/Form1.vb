@@ -740,6 +740,7 @@ Public Class Form1
                     Player.lives = 3
                     Player.score = 0
                     ext = 0
+                    levelclear = False
                     up = False
                     down = False
                     myleft = False

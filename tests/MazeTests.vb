@@ -57,5 +57,22 @@ Public Class MazeTests
         Assert.Equal(score + 1 + 200, Player.score)
         Assert.Equal(Form1.State.GAME, State(f))
         Assert.True(m.maze_count(1) > 1)
+
+        ' caught in the frame that eats the last dot: the next game starts on level 1
+        Press(f, "c"c)
+        last = Array.IndexOf(m.txtmaze, 1)
+        Player.PosX = last Mod 19
+        Player.PosY = last \ 19
+        Dim g As Mover = Field(f, "ghost")(0)
+        g.counter = 0
+        g.PosX = Player.PosX
+        g.PosY = Player.PosY
+        Paint(f)
+        Assert.Equal(Form1.State.OVER, State(f))
+        For Each c In "   "
+            Press(f, c)
+        Next
+        Paint(f)
+        Assert.Equal(1, Field(f, "level"))
     End Sub
 End Class
