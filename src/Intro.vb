@@ -93,6 +93,10 @@ Public Class Intro
         ' Replaces the starting height of 335 so the form ends 10 pixels below the image button.
         f.ClientSize = New Size(480, b_cashback.Top + b_cashback.Height + 10)
         f.ShowDialog()
+        ' A form shown modally is not disposed when it closes, and disposing it leaves its
+        ' background image alone.
+        f.Dispose()
+        pic.Dispose()
     End Sub
 
     Private Function openwebpage(myurl As String) As Boolean

@@ -17,19 +17,21 @@ Public Class StartTests
 
     <Fact>
     Sub IntroOpensTheWelcomeDialogWithItsPictureButton()
-        Dim picture As Button = Nothing
+        Dim picture As Button = Nothing, width As Integer
         Dim closer As New Timer With {.Interval = 300}
         AddHandler closer.Tick,
             Sub()
                 closer.Stop()
                 For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
                     picture = dialog.Controls("playasia")
+                    width = picture.BackgroundImage.Width
                     dialog.Close()
                 Next
             End Sub
         closer.Start()
         Dim splash As New Intro
         splash.Show()
-        Assert.Equal(200, picture.BackgroundImage.Width)
+        Assert.Equal(200, width)
+        Assert.True(picture.IsDisposed)
     End Sub
 End Class
