@@ -422,7 +422,7 @@ Public Class Form1
 
     Sub fruit_add()
         ' get random position to place the fruit
-        Dim i As Single = Int(Rnd() * (UBound(mymaze.txtmaze)))
+        Dim i As Integer = Int(Rnd() * (UBound(mymaze.txtmaze)))
 
         ' If the chosen cell is not empty, no fruit appears this second.
         If mymaze.txtmaze(i) = 0 Then ' add fruit only to empty space
@@ -469,7 +469,6 @@ Public Class Form1
                 p2 = g.PosY * 32 + g.OldY
                 e.Graphics.DrawImage(ghost_sprite(4), p1, p2)
             End If
-            g = Nothing
         Next
     End Sub
 
@@ -565,8 +564,6 @@ Public Class Form1
                 g.PosY = g.PosY + g.DirY
                 g.OldY = 0
             End If
-
-            g = Nothing
         Next
 
     End Sub
