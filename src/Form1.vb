@@ -149,10 +149,9 @@ Public Class Form1
 
                 Dim p1, p2 As Integer
 
-                ' Tiles are 32 px, the maze is shifted 16 px right, and OldX/OldY hold the pixel
-                ' offset into the next tile.
-                p1 = 16 + Player.PosX * 32 + Player.OldX
-                p2 = Player.PosY * 32 + Player.OldY
+                ' Tiles are 32 px, and the maze is shifted 16 px right.
+                p1 = 16 + Player.PosX * 32 + Player.OffsetX
+                p2 = Player.PosY * 32 + Player.OffsetY
 
                 ' Without power the player is drawn normally, and with any power left the powered
                 ' sprite shows. This screen never flashes.
@@ -183,8 +182,8 @@ Public Class Form1
 
         Dim p1, p2 As Integer
 
-        p1 = 16 + Player.PosX * 32 + Player.OldX
-        p2 = Player.PosY * 32 + Player.OldY
+        p1 = 16 + Player.PosX * 32 + Player.OffsetX
+        p2 = Player.PosY * 32 + Player.OffsetY
 
         If Player.counter = 0 Then
             e.Graphics.DrawImage(spriteno(5), p1, p2)
@@ -226,7 +225,7 @@ Public Class Form1
         ghost_update()
 
         ' Turns, pickups and wall checks happen only when the player is exactly on a tile.
-        If Player.OldX = 0 And Player.OldY = 0 Then
+        If Player.OffsetX = 0 And Player.OffsetY = 0 Then
             ' Passing any side opening stops the player, so he halts at every junction unless a
             ' direction key is held.
             If Player.DirX <> 0 Then
@@ -291,16 +290,16 @@ Public Class Form1
 
         ' The player moves 2 px per frame, so a 32 px tile takes 16 frames. The offset must land
         ' exactly on plus or minus 32, so the step has to divide 32.
-        Player.OldX += Player.DirX * 2
-        Player.OldY += Player.DirY * 2
+        Player.OffsetX += Player.DirX * 2
+        Player.OffsetY += Player.DirY * 2
 
-        If Player.OldX = 32 Or Player.OldX = -32 Then
+        If Player.OffsetX = 32 Or Player.OffsetX = -32 Then
             Player.PosX += Player.DirX
-            Player.OldX = 0
+            Player.OffsetX = 0
         End If
-        If Player.OldY = 32 Or Player.OldY = -32 Then
+        If Player.OffsetY = 32 Or Player.OffsetY = -32 Then
             Player.PosY += Player.DirY
-            Player.OldY = 0
+            Player.OffsetY = 0
         End If
 
         If levelclear = True Then
@@ -443,8 +442,8 @@ Public Class Form1
         ghost(3).PosX = 17 : ghost(3).PosY = 13
 
         For i = 0 To UBound(ghost)
-            ghost(i).OldX = 0
-            ghost(i).OldY = 0
+            ghost(i).OffsetX = 0
+            ghost(i).OffsetY = 0
             ghost(i).DirX = 1
             ghost(i).counter = 0
         Next
@@ -461,12 +460,12 @@ Public Class Form1
             g = ghost(i)
 
             If g.counter = 0 Then
-                p1 = 16 + g.PosX * 32 + g.OldX
-                p2 = g.PosY * 32 + g.OldY
+                p1 = 16 + g.PosX * 32 + g.OffsetX
+                p2 = g.PosY * 32 + g.OffsetY
                 e.Graphics.DrawImage(ghost_sprite(i), p1, p2)
             Else
-                p1 = 16 + g.PosX * 32 + g.OldX
-                p2 = g.PosY * 32 + g.OldY
+                p1 = 16 + g.PosX * 32 + g.OffsetX
+                p2 = g.PosY * 32 + g.OffsetY
                 e.Graphics.DrawImage(ghost_sprite(4), p1, p2)
             End If
         Next
@@ -498,7 +497,7 @@ Public Class Form1
         For i = 0 To UBound(ghost)
             g = ghost(i)
             ' Ghosts choose a direction only when exactly on a tile.
-            If g.OldX = 0 And g.OldY = 0 Then
+            If g.OffsetX = 0 And g.OffsetY = 0 Then
 
                 ' are we passing a junction?
                 d = False
@@ -552,17 +551,17 @@ Public Class Form1
             ' Eaten ghosts stay frozen until their counter runs out. Live ghosts move 1 px per
             ' frame, half the player's speed.
             If g.counter = 0 Then
-                g.OldX += g.DirX
-                g.OldY += g.DirY
+                g.OffsetX += g.DirX
+                g.OffsetY += g.DirY
             End If
 
-            If g.OldX = 32 Or g.OldX = -32 Then
+            If g.OffsetX = 32 Or g.OffsetX = -32 Then
                 g.PosX = g.PosX + g.DirX
-                g.OldX = 0
+                g.OffsetX = 0
             End If
-            If g.OldY = 32 Or g.OldY = -32 Then
+            If g.OffsetY = 32 Or g.OffsetY = -32 Then
                 g.PosY = g.PosY + g.DirY
-                g.OldY = 0
+                g.OffsetY = 0
             End If
         Next
 
@@ -613,7 +612,7 @@ Public Class Form1
         ' The player hit box is 24 by 24 px, inset 4 px into the 32 px sprite. It is tested at
         ' corners px and px+23, py and py+23 against the ghost's full 32 px square. Neither side
         ' adds the 16 px draw shift, so the comparison still lines up.
-        px = (Player.PosX * 32) + Player.OldX + 4
+        px = (Player.PosX * 32) + Player.OffsetX + 4
         For i = 0 To UBound(ghost)
 
             ' Frozen ghosts are ignored, so an eaten ghost cannot kill the player or be eaten
@@ -622,11 +621,11 @@ Public Class Form1
 
                 If Player.counter = 0 Then
                     ' player does not have a power tablet, so if he meets a ghost he will die
-                    py = Player.PosY * 32 + Player.OldY + 4
+                    py = Player.PosY * 32 + Player.OffsetY + 4
                     For d = 0 To 1
                         With ghost(i)
-                            gx = .PosX * 32 + .OldX
-                            gy = .PosY * 32 + .OldY
+                            gx = .PosX * 32 + .OffsetX
+                            gy = .PosY * 32 + .OffsetY
 
                             If px >= gx And px <= gx + 31 Then
 
@@ -647,11 +646,11 @@ Public Class Form1
 
                 Else
                     ' player has a power tablet so if he meets a ghost, it will die
-                    py = Player.PosY * 32 + Player.OldY + 4
+                    py = Player.PosY * 32 + Player.OffsetY + 4
                     For d = 0 To 1
                         With ghost(i)
-                            gx = .PosX * 32 + .OldX
-                            gy = .PosY * 32 + .OldY
+                            gx = .PosX * 32 + .OffsetX
+                            gy = .PosY * 32 + .OffsetY
 
                             If px >= gx And px <= gx + 31 Then
                                 If py >= gy And py <= gy + 31 Then

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class Mover
     Public PosX As Integer, PosY As Integer
-    Public OldX As Integer, OldY As Integer
+    Public OffsetX As Integer, OffsetY As Integer
     Public DirX As Integer, DirY As Integer
     Public counter As Integer
 End Class

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Module Player
     Public PosX As Integer, PosY As Integer
-    Public OldX As Integer, OldY As Integer
+    Public OffsetX As Integer, OffsetY As Integer
     Public DirX As Integer, DirY As Integer
     Public counter As Integer
     Public score As Integer
@@ -15,7 +15,7 @@ Public Module Player
     ''' Puts the player at rest on his tile with no power left. The score is kept.
     ''' </summary>
     Sub clear()
-        OldX = 0 : OldY = 0
+        OffsetX = 0 : OffsetY = 0
         DirX = 0 : DirY = 0
         counter = 0
     End Sub
