@@ -14,15 +14,15 @@ Public Class Intro
             .StartPosition = FormStartPosition.CenterParent
         End With
 
-        Dim lbl_hdr1 As New Label
-        With lbl_hdr1
+        Dim lbl_site_hdr As New Label
+        With lbl_site_hdr
             .Width = f.ClientRectangle.Width
             .Font = hdr_font
             .Text = "Home Page"
             .Left = 10
             .Top = 10
         End With
-        f.Controls.Add(lbl_hdr1)
+        f.Controls.Add(lbl_site_hdr)
 
         Dim lbl_site As New Label
         With lbl_site
@@ -33,7 +33,7 @@ Public Class Intro
             ' next control's Top reads.
             .AutoSize = True
             .Text = "Click the button below to find updates and more games and applications!"
-            .Top = lbl_hdr1.Top + lbl_hdr1.Height
+            .Top = lbl_site_hdr.Top + lbl_site_hdr.Height
             .Left = 10
         End With
         f.Controls.Add(lbl_site)
@@ -50,15 +50,15 @@ Public Class Intro
         AddHandler b_site.Click, AddressOf ButtonClick
         f.Controls.Add(b_site)
 
-        Dim lbl_hdr As New Label
-        With lbl_hdr
+        Dim lbl_cashback_hdr As New Label
+        With lbl_cashback_hdr
             .Width = f.ClientRectangle.Width
             .Font = hdr_font
             .Text = "Support This Game"
             .Top = b_site.Top + b_site.Height + 20
             .Left = 10
         End With
-        f.Controls.Add(lbl_hdr)
+        f.Controls.Add(lbl_cashback_hdr)
 
         Dim lbl_cashback As New Label
         With lbl_cashback
@@ -68,7 +68,7 @@ Public Class Intro
             .AutoSize = True
             .Text += "Earn money shopping online with the UK's"
             .Text += " leading cashback website! Click the button below to find out more!"
-            .Top = lbl_hdr.Top + lbl_hdr.Height
+            .Top = lbl_cashback_hdr.Top + lbl_cashback_hdr.Height
             .Left = 10
         End With
         f.Controls.Add(lbl_cashback)
